@@ -44,4 +44,22 @@ Namespace CVLKYCCheck
     Public Interface PANInquirySoapChannel
         Inherits CVLIntegration.CVLKYCCheck.PANInquirySoap, System.ServiceModel.IClientChannel
     End Interface
+    
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.ServiceModel", "4.0.0.0")>  _
+    Partial Public Class PANInquirySoapClient
+        Inherits System.ServiceModel.ClientBase(Of CVLIntegration.CVLKYCCheck.PANInquirySoap)
+        Implements CVLIntegration.CVLKYCCheck.PANInquirySoap
+        
+        Public Sub New(ByVal endpointConfigurationName As String)
+            MyBase.New(endpointConfigurationName)
+        End Sub
+        
+        Public Function GetPanStatus(ByVal PAN As String, ByVal Username As String, ByVal PosCode As String, ByVal Password As String, ByVal PassKey As String) As System.Xml.XmlNode Implements CVLIntegration.CVLKYCCheck.PANInquirySoap.GetPanStatus
+            Return MyBase.Channel.GetPanStatus(PAN, Username, PosCode, Password, PassKey)
+        End Function
+        
+        Public Function GetPassword(ByVal Password As String, ByVal PassKey As String) As String Implements CVLIntegration.CVLKYCCheck.PANInquirySoap.GetPassword
+            Return MyBase.Channel.GetPassword(Password, PassKey)
+        End Function
+    End Class
 End Namespace
