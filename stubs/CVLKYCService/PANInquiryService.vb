@@ -53,10 +53,7 @@ Public Class PANInquiryService
 
         Dim data As New XmlDocument
         data.Load(IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "PANs.xml"))
-        Dim found As XmlElement = Nothing
-        For Each entry As XmlElement In data.DocumentElement.ChildNodes.OfType(Of XmlElement)()
-            If entry.GetAttribute("No") = PAN Then found = entry
-        Next
+        Dim found As XmlElement = data.DocumentElement.ChildNodes.OfType(Of XmlElement)().FirstOrDefault(Function(entry) entry.GetAttribute("No") = PAN)
         ' The client's XmlNode is the result element, so PanStatusOutput goes one level inside it.
         Dim reply As New XmlDocument
         Dim output As XmlElement = reply.AppendChild(reply.CreateElement("GetPanStatusResult")).AppendChild(reply.CreateElement("PanStatusOutput"))

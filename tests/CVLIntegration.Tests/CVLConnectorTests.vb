@@ -13,9 +13,6 @@ End Class
 Public Class CVLConnectorTests
     Implements IClassFixture(Of ServiceFixture)
 
-    Public Sub New(ByVal fixture As ServiceFixture)
-    End Sub
-
     Private Shared Function Request(ByVal xml As String) As XmlDocument
         Dim doc As New XmlDocument
         doc.LoadXml(xml)
