@@ -28,9 +28,10 @@ Public Class PANInquiryService
     End Sub
 
     Private Shared Function Cipher(ByVal PassKey As String) As Aes
+        Dim keyBytes As Byte() = Text.Encoding.UTF8.GetBytes(PassKey)
         Dim aes As Aes = Aes.Create()
-        aes.Key = SHA256.Create().ComputeHash(Text.Encoding.UTF8.GetBytes(PassKey))
-        aes.IV = MD5.Create().ComputeHash(Text.Encoding.UTF8.GetBytes(PassKey))
+        aes.Key = SHA256.Create().ComputeHash(keyBytes)
+        aes.IV = MD5.Create().ComputeHash(keyBytes)
         Return aes
     End Function
 
