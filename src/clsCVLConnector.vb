@@ -157,7 +157,7 @@ Public Class clsCVLConnector
             ' Logs the stack trace and inner exception under the request ID, then rethrows.
             ' Failures from the wrappers below are therefore logged twice.
             CommonLib.clsWriteErrorLog.WriteLogFilethrd("Error in CVLPanStatusResponse Request ID:" & iRequest_Id, ex.StackTrace, 0, If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString()), "", "", "")
-            Throw ex
+            Throw
 
         End Try
     End Function
@@ -176,7 +176,7 @@ Public Class clsCVLConnector
             ' This log keeps the message and inner exception but not the stack trace. The outer
             ' handler in CVLPanStatusResponse records that trace after the rethrow.
             CommonLib.clsWriteErrorLog.WriteLogFilethrd("Error : Get Pan Status Service Call Request ID:" & iRequest_Id & " - Details", "", 0, ex.Message + vbCr + If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString()), "", "", "")
-            Throw ex
+            Throw
         End Try
 
     End Function
@@ -195,7 +195,7 @@ Public Class clsCVLConnector
             Return GetPasswordresult
         Catch ex As Exception
             CommonLib.clsWriteErrorLog.WriteLogFilethrd("Error : Get Password Service Call Request ID:" & iRequest_Id & " - Details", "", 0, ex.Message + vbCr + If(ex.InnerException Is Nothing, String.Empty, ex.InnerException.ToString()), "", "", "")
-            Throw ex
+            Throw
         End Try
 
     End Function
