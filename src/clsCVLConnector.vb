@@ -91,9 +91,9 @@ Public Class clsCVLConnector
                 mJointHolder1 = xmlDocIntegraRequest.GetElementsByTagName("JointHolder1PAN").Item(0).InnerText.ToString()
                 If mJointHolder1.Trim.ToString <> String.Empty Then
                     mJointHolder1PAN = GetPanStatus(mJointHolder1, mUserName, poscode, mPassword, mPassKey.ToString(), iRequest_Id)
-                    Dim _xmlDocElemJointHolder1PANPAN As XmlElement = _xmlDoc.CreateElement("JointHolder1PAN")
-                    _xmlDocElemJointHolder1PANPAN.InnerXml = mJointHolder1PAN.InnerXml.ToString()
-                    _xmlDocElem.AppendChild(_xmlDocElemJointHolder1PANPAN)
+                    Dim _xmlDocElemJointHolder1PAN As XmlElement = _xmlDoc.CreateElement("JointHolder1PAN")
+                    _xmlDocElemJointHolder1PAN.InnerXml = mJointHolder1PAN.InnerXml.ToString()
+                    _xmlDocElem.AppendChild(_xmlDocElemJointHolder1PAN)
 
                 End If
             End If
