@@ -43,9 +43,7 @@ Public Class clsCVLConnector
             ' password is encrypted with it.
             If mPassKey.Trim.ToString() = String.Empty Then
 
-                Dim _guid As Guid
-                _guid = Guid.NewGuid
-                mPassKey = _guid.ToString
+                mPassKey = Guid.NewGuid.ToString
             End If
             Dim mPassword As String = String.Empty
             Dim mUserName As String = clsCVLStaticParameters.userName.ToString()
