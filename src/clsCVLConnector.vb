@@ -46,7 +46,7 @@ Public Class clsCVLConnector
                 mPassKey = Guid.NewGuid.ToString
             End If
             Dim mPassword As String = String.Empty
-            Dim mUserName As String = clsCVLStaticParameters.userName.ToString()
+            Dim mUserName As String = clsCVLStaticParameters.userName
             Dim mPan As String
             Dim mJointHolder1 As String
             Dim mJointHolder2 As String
@@ -68,14 +68,14 @@ Public Class clsCVLConnector
             End If
             ' This must come before any status lookup, because each lookup sends the value
             ' returned here as its password.
-            mPassword = GetPassword(clsCVLStaticParameters.password, mPassKey.ToString(), iRequest_Id)
+            mPassword = GetPassword(clsCVLStaticParameters.password, mPassKey, iRequest_Id)
 
             ' Only the first element with this tag anywhere in the request counts. A missing or
             ' whitespace-only value makes no remote call and adds no element.
             If xmlDocIntegraRequest.GetElementsByTagName("PrimaryHolderPAN").Count > 0 Then
                 mPan = xmlDocIntegraRequest.GetElementsByTagName("PrimaryHolderPAN").Item(0).InnerText.ToString()
                 If mPan.Trim.ToString <> String.Empty Then
-                    mPrimaryHolderPAN = GetPanStatus(mPan, mUserName, poscode, mPassword, mPassKey.ToString(), iRequest_Id)
+                    mPrimaryHolderPAN = GetPanStatus(mPan, mUserName, poscode, mPassword, mPassKey, iRequest_Id)
                     Dim _xmlDocElemPrimaryHolderPAN As XmlElement = _xmlDoc.CreateElement("PrimaryHolderPAN")
                     ' Copies the reply's inner markup as a string, which works across documents. A
                     ' Nothing reply would throw here and abort the whole response.
@@ -88,7 +88,7 @@ Public Class clsCVLConnector
             If xmlDocIntegraRequest.GetElementsByTagName("JointHolder1PAN").Count > 0 Then
                 mJointHolder1 = xmlDocIntegraRequest.GetElementsByTagName("JointHolder1PAN").Item(0).InnerText.ToString()
                 If mJointHolder1.Trim.ToString <> String.Empty Then
-                    mJointHolder1PAN = GetPanStatus(mJointHolder1, mUserName, poscode, mPassword, mPassKey.ToString(), iRequest_Id)
+                    mJointHolder1PAN = GetPanStatus(mJointHolder1, mUserName, poscode, mPassword, mPassKey, iRequest_Id)
                     Dim _xmlDocElemJointHolder1PAN As XmlElement = _xmlDoc.CreateElement("JointHolder1PAN")
                     _xmlDocElemJointHolder1PAN.InnerXml = mJointHolder1PAN.InnerXml.ToString()
                     _xmlDocElem.AppendChild(_xmlDocElemJointHolder1PAN)
@@ -98,7 +98,7 @@ Public Class clsCVLConnector
             If xmlDocIntegraRequest.GetElementsByTagName("JointHolder2PAN").Count > 0 Then
                 mJointHolder2 = xmlDocIntegraRequest.GetElementsByTagName("JointHolder2PAN").Item(0).InnerText.ToString()
                 If mJointHolder2.Trim.ToString <> String.Empty Then
-                    mJointHolder2PAN = GetPanStatus(mJointHolder2, mUserName, poscode, mPassword, mPassKey.ToString(), iRequest_Id)
+                    mJointHolder2PAN = GetPanStatus(mJointHolder2, mUserName, poscode, mPassword, mPassKey, iRequest_Id)
                     Dim _xmlDocElemJointHolder2PAN As XmlElement = _xmlDoc.CreateElement("JointHolder2PAN")
                     _xmlDocElemJointHolder2PAN.InnerXml = mJointHolder2PAN.InnerXml.ToString()
                     _xmlDocElem.AppendChild(_xmlDocElemJointHolder2PAN)
@@ -108,7 +108,7 @@ Public Class clsCVLConnector
             If xmlDocIntegraRequest.GetElementsByTagName("JointHolder3PAN").Count > 0 Then
                 mJointHolder3 = xmlDocIntegraRequest.GetElementsByTagName("JointHolder3PAN").Item(0).InnerText.ToString()
                 If mJointHolder3.Trim.ToString <> String.Empty Then
-                    mJointHolder3PAN = GetPanStatus(mJointHolder3, mUserName, poscode, mPassword, mPassKey.ToString(), iRequest_Id)
+                    mJointHolder3PAN = GetPanStatus(mJointHolder3, mUserName, poscode, mPassword, mPassKey, iRequest_Id)
                     Dim _xmlDocElemJointHolder3PAN As XmlElement = _xmlDoc.CreateElement("JointHolder3PAN")
                     _xmlDocElemJointHolder3PAN.InnerXml = mJointHolder3PAN.InnerXml.ToString()
                     _xmlDocElem.AppendChild(_xmlDocElemJointHolder3PAN)
@@ -120,7 +120,7 @@ Public Class clsCVLConnector
 
                 mHUF = xmlDocIntegraRequest.GetElementsByTagName("HUFPAN").Item(0).InnerText.ToString()
                 If mHUF.Trim.ToString <> String.Empty Then
-                    mHufPAN = GetPanStatus(mHUF, mUserName, poscode, mPassword, mPassKey.ToString(), iRequest_Id)
+                    mHufPAN = GetPanStatus(mHUF, mUserName, poscode, mPassword, mPassKey, iRequest_Id)
 
                     Dim _xmlDocElemHUFPAN As XmlElement = _xmlDoc.CreateElement("HUFPAN")
                     _xmlDocElemHUFPAN.InnerXml = mHufPAN.InnerXml.ToString()
@@ -132,7 +132,7 @@ Public Class clsCVLConnector
             If xmlDocIntegraRequest.GetElementsByTagName("GUARDIANPAN").Count > 0 Then
                 mGuardian = xmlDocIntegraRequest.GetElementsByTagName("GUARDIANPAN").Item(0).InnerText.ToString()
                 If mGuardian.Trim.ToString <> String.Empty Then
-                    mGuardianpan = GetPanStatus(mGuardian, mUserName, poscode, mPassword, mPassKey.ToString(), iRequest_Id)
+                    mGuardianpan = GetPanStatus(mGuardian, mUserName, poscode, mPassword, mPassKey, iRequest_Id)
                     Dim _xmlDocElemGuardianpan As XmlElement = _xmlDoc.CreateElement("GUARDIANPAN")
                     _xmlDocElemGuardianpan.InnerXml = mGuardianpan.InnerXml.ToString()
                     _xmlDocElem.AppendChild(_xmlDocElemGuardianpan)
