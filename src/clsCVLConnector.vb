@@ -187,8 +187,7 @@ Public Class clsCVLConnector
 
         Try
             CommonLib.clsWriteErrorLog.WriteLogFilethrd("Begin : Get Password Service Call Request ID:" & iRequest_Id, "", 0, "", "", "", "")
-            Dim GetPasswordresult As String = String.Empty
-            GetPasswordresult = cvlcheck.GetPassword(password, PassKey)
+            Dim GetPasswordresult As String = cvlcheck.GetPassword(password, PassKey)
             CommonLib.clsWriteErrorLog.WriteLogFilethrd("End : Get Password Service Call Request ID:" & iRequest_Id, "", 0, "", "", "", "")
             Return GetPasswordresult
         Catch ex As Exception
